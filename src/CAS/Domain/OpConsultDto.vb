@@ -1,0 +1,7 @@
+Namespace Cylaza.Sysatro.CAS.Domain
+
+    ' Created by the print preview page; it calls no members.
+    Public Class OpConsultDto
+    End Class
+
+End Namespace

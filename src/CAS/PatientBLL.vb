@@ -1,0 +1,7 @@
+Namespace Cylaza.Sysatro.CAS
+
+    ' Created by the print preview page; it calls no members.
+    Public Class PatientBLL
+    End Class
+
+End Namespace
