@@ -2,6 +2,7 @@
 # Installs what is missing, builds the site, loads the schema and starts PostgreSQL,
 # fastcgi-mono-server4 and nginx on 127.0.0.1. Prints the page's URL.
 set -e
+export PGOPTIONS=--client-min-messages=warning
 cd "$(dirname "$0")"
 if ! dpkg -s mono-complete mono-fastcgi-server4 nginx postgresql curl >/dev/null 2>&1; then
     apt-get update -qq
