@@ -21,5 +21,5 @@ nginx -p "$PWD" -c "$PWD/nginx.conf" -e run/nginx-error.log -s stop 2>/dev/null 
 echo $! > run/fastcgi.pid
 nginx -p "$PWD" -c "$PWD/nginx.conf" -e run/nginx-error.log
 URL="http://127.0.0.1:8088/BBPrintPreview.aspx"
-for i in $(seq 60); do curl -so /dev/null "$URL" && break; sleep 1; done
+for i in $(seq 60); do curl -sfo /dev/null "$URL" && break; sleep 1; done
 echo "$URL?Page=BulkSale&Slno=<sale serial>&dDate=<dd/MM/yyyy>&Hocode=<code>"
