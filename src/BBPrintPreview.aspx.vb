@@ -28,13 +28,13 @@ Partial Class BloodBank_BBPrintPreview
 
     Private Sub BulkDetailsPrintPreview(ByVal Slno As String, ByVal dDate As String, ByVal HoCode As String)
         Dim dtData As DataTable = New DataTable
-        Dim strPath As String
+        Dim strHtml As String
         Dim strbuilder As StringBuilder = New StringBuilder()
         Dim objFileInfo As IO.FileInfo
         Dim sr As StreamReader
         Dim _FileData As String
         Dim dDateTime As DateTime = Nothing
-        strPath = ""
+        strHtml = ""
         Dim HTMPath As String
         Dim strEnquiryNumber As String = ""
         HTMPath = ConfigurationManager.AppSettings.Get("PhysicalApplicationPath") + "/BloodBank/html/"
@@ -42,26 +42,26 @@ Partial Class BloodBank_BBPrintPreview
         sr = objFileInfo.OpenText()
         ' The template is decoded once here. Values inserted later are HTML-encoded separately and
         ' are not decoded again.
-        strPath = Server.HtmlDecode(sr.ReadToEnd())
+        strHtml = Server.HtmlDecode(sr.ReadToEnd())
         sr.Close()
 
         Try
-            ' The hospital name and address placeholders are replaced inside strPath by reference.
-            Dim HptlDt As Boolean = HospitalInformationIncReport(strPath, "P")
+            ' The hospital name and address placeholders are replaced inside strHtml by reference.
+            Dim HptlDt As Boolean = HospitalInformationIncReport(strHtml, "P")
             ' Shown now so that if a later step throws, the catch only logs and the page still
             ' displays the template with the hospital details filled in. The full result replaces
             ' it further down.
-            PrintAreaDiv.InnerHtml = strPath
+            PrintAreaDiv.InnerHtml = strHtml
             ' A missing session value compares equal to an empty string, so in that case
             ' [UserName] is simply cleared.
             If Session("Username") <> "" Then
-                strPath = strPath.Replace("[UserName]", HttpUtility.HtmlEncode(StrConv(Session("Username"), VbStrConv.ProperCase)))
+                strHtml = strHtml.Replace("[UserName]", HttpUtility.HtmlEncode(StrConv(Session("Username"), VbStrConv.ProperCase)))
             Else
-                strPath = strPath.Replace("[UserName]", "")
+                strHtml = strHtml.Replace("[UserName]", "")
             End If
 
-            strPath = strPath.Replace("[PrintedDate]", StrConv(objGenFun.GetDateString(DateTime.Now, "dd/MM/yyyy"), VbStrConv.ProperCase))
-            strPath = strPath.Replace("[ReportName]", "Bulk Sale Report")
+            strHtml = strHtml.Replace("[PrintedDate]", StrConv(objGenFun.GetDateString(DateTime.Now, "dd/MM/yyyy"), VbStrConv.ProperCase))
+            strHtml = strHtml.Replace("[ReportName]", "Bulk Sale Report")
             ' dDate is expected in dd/MM/yyyy form. The parsed value selects which day's bulk
             ' sales are loaded.
             objGenFun.ConvertToDate(dDate, dDateTime, "dd/MM/yyyy")
@@ -74,13 +74,13 @@ Partial Class BloodBank_BBPrintPreview
                 If dr.Count > 0 Then
                     ' Header fields come only from the first matching row. Every matching row
                     ' becomes one bag line in the table below.
-                    strPath = strPath.Replace("[EntryDt]", objGenFun.GetDateString(dr(0)("BSD_SDATE"), "dd/MM/yyyy"))
-                    strPath = strPath.Replace("[LabTech]", HttpUtility.HtmlEncode(CStr(dr(0)("LTC_DESC"))))
-                    strPath = strPath.Replace("[SupplierName]", HttpUtility.HtmlEncode(dr(0)("SUPPLIERNAME").ToString))
-                    strPath = strPath.Replace("[SupplierAddress]", HttpUtility.HtmlEncode(CStr(IIf(IsDBNull(dr(0)("ADDRESS")), "", dr(0)("ADDRESS")))))
-                    strPath = strPath.Replace("[SupplierPhone]", HttpUtility.HtmlEncode(CStr(IIf(IsDBNull(dr(0)("MOBILENUM")), "", dr(0)("MOBILENUM")))))
-                    strPath = strPath.Replace("[Remarks]", HttpUtility.HtmlEncode(CStr(dr(0)("BSC_REMARKS"))))
-                    strPath = strPath.Replace("[BillNo]", HttpUtility.HtmlEncode(dr(0)("BM_NO").ToString))
+                    strHtml = strHtml.Replace("[EntryDt]", objGenFun.GetDateString(dr(0)("BSD_SDATE"), "dd/MM/yyyy"))
+                    strHtml = strHtml.Replace("[LabTech]", HttpUtility.HtmlEncode(CStr(dr(0)("LTC_DESC"))))
+                    strHtml = strHtml.Replace("[SupplierName]", HttpUtility.HtmlEncode(dr(0)("SUPPLIERNAME").ToString))
+                    strHtml = strHtml.Replace("[SupplierAddress]", HttpUtility.HtmlEncode(CStr(IIf(IsDBNull(dr(0)("ADDRESS")), "", dr(0)("ADDRESS")))))
+                    strHtml = strHtml.Replace("[SupplierPhone]", HttpUtility.HtmlEncode(CStr(IIf(IsDBNull(dr(0)("MOBILENUM")), "", dr(0)("MOBILENUM")))))
+                    strHtml = strHtml.Replace("[Remarks]", HttpUtility.HtmlEncode(CStr(dr(0)("BSC_REMARKS"))))
+                    strHtml = strHtml.Replace("[BillNo]", HttpUtility.HtmlEncode(dr(0)("BM_NO").ToString))
                     ' Without a bill serial, the bill date and patient placeholders are cleared so
                     ' their tags do not show on the printout.
                     If dr(0)("BMC_SLNO").ToString.Trim <> "" Then
@@ -89,7 +89,7 @@ Partial Class BloodBank_BBPrintPreview
                         dtbill = objBloodBankBLL.GetBillDetails("", Date.Today, dr(0)("BMC_SLNO").ToString)
 
                         If dtbill.Rows.Count > 0 Then
-                            strPath = strPath.Replace("[BillDate]", objGenFun.GetDateString(CDate(dtbill.Rows(0)("BMD_DATE")), "dd/MM/yyyy"))
+                            strHtml = strHtml.Replace("[BillDate]", objGenFun.GetDateString(CDate(dtbill.Rows(0)("BMD_DATE")), "dd/MM/yyyy"))
                             Dim strPatDetl As String = ""
                             ' Builds text like "P100 Name, 45 /M", then adds ",Mob : ..." and
                             ' ",Address : ..." only when those values are non-empty.
@@ -100,14 +100,14 @@ Partial Class BloodBank_BBPrintPreview
                             If dtbill.Rows(0)("BMC_LOADD1").ToString <> "" Then
                                 strPatDetl = strPatDetl & ",Address : " & dtbill.Rows(0)("BMC_LOADD1").ToString
                             End If
-                            strPath = strPath.Replace("[PatDetails]", HttpUtility.HtmlEncode(strPatDetl))
+                            strHtml = strHtml.Replace("[PatDetails]", HttpUtility.HtmlEncode(strPatDetl))
                         Else
-                            strPath = strPath.Replace("[BillDate]", "")
-                            strPath = strPath.Replace("[PatDetails]", "")
+                            strHtml = strHtml.Replace("[BillDate]", "")
+                            strHtml = strHtml.Replace("[PatDetails]", "")
                         End If
                     Else
-                        strPath = strPath.Replace("[BillDate]", "")
-                        strPath = strPath.Replace("[PatDetails]", "")
+                        strHtml = strHtml.Replace("[BillDate]", "")
+                        strHtml = strHtml.Replace("[PatDetails]", "")
                     End If
                     strbuilder.AppendLine("<table class='TableData' style='width:100%;overflow:scroll; padding:5px;'>")
                     strbuilder.AppendLine("<thead style='font-weight:bold; background-color:#ccc;'>")
@@ -137,8 +137,8 @@ Partial Class BloodBank_BBPrintPreview
             ' When no sale data or no matching row is found, the builder is empty. The table is
             ' then dropped, and the entry, supplier and bill placeholders stay in the output as
             ' literal text.
-            strPath = strPath.Replace("[Details]", strbuilder.ToString)
-            PrintAreaDiv.InnerHtml = strPath
+            strHtml = strHtml.Replace("[Details]", strbuilder.ToString)
+            PrintAreaDiv.InnerHtml = strHtml
         Catch ex As Exception
             objGenFun.AddToLogFile("Method : " & Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex)
         End Try
