@@ -34,7 +34,6 @@ Partial Class BloodBank_BBPrintPreview
         Dim sr As StreamReader
         Dim _FileData As String
         Dim dDateTime As DateTime = Nothing
-        strHtml = ""
         Dim HTMPath As String
         Dim strEnquiryNumber As String = ""
         HTMPath = ConfigurationManager.AppSettings.Get("PhysicalApplicationPath") + "/BloodBank/html/"
@@ -85,15 +84,13 @@ Partial Class BloodBank_BBPrintPreview
                     ' their tags do not show on the printout.
                     If dr(0)("BMC_SLNO").ToString.Trim <> "" Then
                         Dim objBloodBankBLL As BloodBankBLL = New BloodBankBLL
-                        Dim dtbill As DataTable = New DataTable
-                        dtbill = objBloodBankBLL.GetBillDetails("", Date.Today, dr(0)("BMC_SLNO").ToString)
+                        Dim dtbill As DataTable = objBloodBankBLL.GetBillDetails("", Date.Today, dr(0)("BMC_SLNO").ToString)
 
                         If dtbill.Rows.Count > 0 Then
-                            strHtml = strHtml.Replace("[BillDate]", objGenFun.GetDateString(CDate(dtbill.Rows(0)("BMD_DATE")), "dd/MM/yyyy"))
-                            Dim strPatDetl As String = ""
+                            strHtml = strHtml.Replace("[BillDate]", objGenFun.GetDateString(dtbill.Rows(0)("BMD_DATE"), "dd/MM/yyyy"))
                             ' Builds text like "P100 Name, 45 /M", then adds ",Mob : ..." and
                             ' ",Address : ..." only when those values are non-empty.
-                            strPatDetl = dtbill.Rows(0)("PT_NO").ToString & " " & dtbill.Rows(0)("PTC_NAME").ToString & ", " & dtbill.Rows(0)("PTN_YEARAGE").ToString & " /" & dtbill.Rows(0)("PTC_SEX").ToString
+                            Dim strPatDetl As String = dtbill.Rows(0)("PT_NO").ToString & " " & dtbill.Rows(0)("PTC_NAME").ToString & ", " & dtbill.Rows(0)("PTN_YEARAGE").ToString & " /" & dtbill.Rows(0)("PTC_SEX").ToString
                             If dtbill.Rows(0)("BMC_MOBILENO").ToString <> "" Then
                                 strPatDetl = strPatDetl & ",Mob : " & dtbill.Rows(0)("BMC_MOBILENO").ToString
                             End If
@@ -148,7 +145,7 @@ Partial Class BloodBank_BBPrintPreview
         Dim objOpSvc As OpConsultBLL
         Dim opDto As OpConsultDto = New OpConsultDto
         objOpSvc = New OpConsultBLL
-        Dim dtHptl As New DataTable
+        Dim dtHptl As DataTable
         Dim svcHptl As New HospitalBLL
         dtHptl = svcHptl.RetrieveAsDt
         Dim svcPat As New PatientBLL
